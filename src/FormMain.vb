@@ -34,15 +34,16 @@ Public Class FormMain
     Private AdviceData As New List(Of String)
 
     Private MyFont As Drawing.Font ' MathAppli.ttf
+    Private pfc As New Drawing.Text.PrivateFontCollection ' 入力欄のフォント MyFont の元
     ''' <summary>
     ''' Each paint line is a list of segments joined by "#", each segment being
     ''' "text@font@color@x@y". MyF picks the private font and any other value picks メイリオ.
     ''' </summary>
-    Private Const MyF = "MyF"
-    Private Const MeF = "MeF"
+    Friend Const MyF = "MyF"
+    Friend Const MeF = "MeF"
 
     '色コード
-    Private Const Blk = "ð"
+    Friend Const Blk = "ð"
     ''' <summary>
     ''' Color codes are compared against the third field of a segment.
     ''' </summary>
@@ -56,7 +57,7 @@ Public Class FormMain
     ''' <summary>
     ''' Line-feed height used for the scroll extent and for the answer underline offset.
     ''' </summary>
-    Private Const LFU = 22
+    Friend Const LFU = 22
     Private Const LFH = 11
     Private MouseValue As Integer
 
@@ -81,12 +82,10 @@ Public Class FormMain
         Dim BtnWidth As Integer = 80
         Dim BtnHeight As Integer = 30
 
-        Dim pfc As New Drawing.Text.PrivateFontCollection
         pfc.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
         ' This local font, not the MyFont field, goes to the two text boxes. The field is rebuilt
         ' on every paint.
         Dim MyFont As New Drawing.Font(pfc.Families(0), 12.5F)
-        pfc.Dispose()
 
         With LblPolyMul
             .Location = New Point(EdgeY, MenuStrip1.Location.Y + MenuStrip1.Height + EdgeY)

@@ -1598,7 +1598,7 @@ Public Class PolyMul
         'アルファベット一覧 関数ではなくここに置く
         Dim List As New List(Of String)
         ' Collects the letters actually present, so only those get an explicit 1 below.
-        For Each Str In Fm
+        For Each Str As String In Fm
             If Regex.IsMatch(Str, "[A-Za-z]") Then
                 List.Add(Str)
             End If

@@ -121,7 +121,7 @@ Public Class IsOKAsFormula
             IsCorrect = False
 
             If Side = "" Then
-                ErrorMessage.Add("(」と「)」の数が一致していません。")
+                ErrorMessage.Add("「(」と「)」の数が一致していません。")
             Else
                 ErrorMessage.Add(Side & "で「(」と「)」の数が一致していません。")
             End If

@@ -1646,7 +1646,7 @@ Public Class PolyMul
             For k = j To Ans.Length - 1
                 If Ans(i) <> "@" And Ans(k) <> "@" Then
                     If VarTrim(Ans(i)) = VarTrim(Ans(k)) Then
-                        If Add(Ans(i), Ans(k)) = "" Then
+                        If Add(Ans(i), Ans(k)) = "+0" Then
                             Ans(i) = "@"
                         Else
                             Ans(i) = Add(Ans(i), Ans(k))

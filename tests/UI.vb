@@ -24,6 +24,11 @@ Module UI
         Return Global.多項式の乗法指南.My.MyProject.Forms
     End Function
 
+    ''' <summary>A pane of the given width, for BuildPaintData.</summary>
+    Function Pane(Width As Integer) As PictureBox
+        Return New PictureBox With {.Width = Width}
+    End Function
+
     Function Field(Owner As Object, Name As String) As Object
         Return Owner.GetType.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Owner)
     End Function

@@ -41,9 +41,9 @@ Partial Class AboutBox1
         'OKButton
         '
         Me.OKButton.DialogResult = System.Windows.Forms.DialogResult.OK
-        Me.OKButton.Location = New System.Drawing.Point(185, 85)
+        Me.OKButton.Location = New System.Drawing.Point(180, 80)
         Me.OKButton.Name = "OKButton"
-        Me.OKButton.Size = New System.Drawing.Size(75, 25)
+        Me.OKButton.Size = New System.Drawing.Size(80, 30)
         Me.OKButton.TabIndex = 2
         Me.OKButton.Text = "OK"
         Me.OKButton.UseVisualStyleBackColor = True

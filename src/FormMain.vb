@@ -34,7 +34,7 @@ Public Class FormMain
     Private AdviceData As New List(Of String)
 
     Private MyFont As Drawing.Font ' MathAppli.ttf
-    Private pfc As New Drawing.Text.PrivateFontCollection ' 入力欄のフォント MyFont の元
+    Private pfc As New Drawing.Text.PrivateFontCollection ' 入力欄のフォントが使う間は破棄しない
     ''' <summary>
     ''' Each paint line is a list of segments joined by "#", each segment being
     ''' "text@font@color@x@y". MyF picks the private font and any other value picks メイリオ.

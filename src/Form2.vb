@@ -16,11 +16,11 @@ Public Class Form2
         Dim CollAns As New List(Of String)
 
         For Each Row As String In TotalList
-            ' Each line needs a comma or cols(1) throws, and a comma inside a formula shifts text
+            ' A line without a comma has an empty answer, and a comma inside a formula shifts text
             ' into the answer column.
             Dim cols As String() = Row.Split(","c)
             CollFm.Add(cols(0))
-            CollAns.Add(cols(1))
+            CollAns.Add(If(cols.Length > 1, cols(1), ""))
         Next
 
         ' The header line is dropped from both lists, so index i keeps formula and answer paired.
@@ -154,21 +154,32 @@ Public Class Form2
         For Each Row As String In TotalList
             Dim cols As String() = Row.Split(","c)
             CollFm.Add(cols(0))
-            CollAns.Add(cols(1))
+            CollAns.Add(If(cols.Length > 1, cols(1), ""))
         Next
 
         CollFm.RemoveAt(0)
         CollAns.RemoveAt(0)
 
-        ' Row headers count from 1. Non-numeric input throws in CInt, and an out-of-range number
-        ' throws in CollFm.
-        Dim No As Integer = CInt(TxtFmN.Text) - 1
-        Dim Fm As String = CollFm(No)
+        ' Row headers count from 1, and a number outside the rows is refused.
+        Dim No As Integer
+        If Not Integer.TryParse(TxtFmN.Text, No) OrElse No < 1 OrElse No > CollFm.Count Then
+            MessageBox.Show(Me, "式番号には1から" & CollFm.Count & "までの数を入れてください。", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
+        Dim Fm As String = CollFm(No - 1)
 
-        ' No syntax or input-rule check runs here before PolyMul.
-        Dim PolyMulResult As New PolyMul(Fm)
-        Dim Adv As String() = PolyMulResult.ResultAdv()
-        Dim RightAnas As String() = PolyMulResult.ResultRightAnas()
+        ' No syntax or input-rule check runs here before PolyMul, so a formula it cannot take is
+        ' caught as in Button1_Click.
+        Dim Adv As String()
+        Dim RightAnas As String()
+        Try
+            Dim PolyMulResult As New PolyMul(Fm)
+            Adv = PolyMulResult.ResultAdv()
+            RightAnas = PolyMulResult.ResultRightAnas()
+        Catch ex As Exception
+            MessageBox.Show(Me, Fm & "　は計算できません。", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End Try
 
 
         Dim i As Integer = 0

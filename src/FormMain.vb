@@ -102,7 +102,7 @@ Public Class FormMain
         End With
 
         With PicProcess
-            .Location = New Point(TxtEq.Location.X, TxtEq.Location.Y + TxtEq.Height + EdgeY)
+            .Location = New Point(LblProcess.Location.X, LblProcess.Location.Y + LblProcess.Height)
             .Size = New Drawing.Size(TAWX, PWX)
             .BorderStyle = BorderStyle.FixedSingle
         End With
@@ -379,6 +379,7 @@ L0:
             Next
             pfc.Dispose()
             MyFont.Dispose()
+            MeFont.Dispose()
         End If
     End Sub
 
@@ -440,6 +441,7 @@ L0:
             Next
             pfc.Dispose()
             MyFont.Dispose()
+            MeFont.Dispose()
         End If
     End Sub
 
@@ -584,9 +586,10 @@ L0:
     End Function
 
     ''' <summary>
-    ''' "^" is swallowed and remembered, and a later "2" becomes "²", so x^2 is stored as x².
+    ''' "^" is swallowed and remembered, and a "2" typed next becomes "²", so x^2 is stored as x².
     ''' </summary>
     Private Sub TxtMyAns_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TxtMyAns.KeyPress
+        If e.KeyChar <> "2" Then IsPushedHat = False
         If e.KeyChar = "^" Then
             e.Handled = True
             IsPushedHat = True

@@ -26,7 +26,8 @@ Public Class InputControl
 #End Region
         '(   )(   )または(   )²という形になないのは不許可
         Dim Reg As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("^\([^()]+\)\([^()]+\)$|^\([^()]+\)²$")
-        If Reg.IsMatch(Fm) = False Then
+        Dim IsBracketForm As Boolean = Reg.IsMatch(Fm)
+        If IsBracketForm = False Then
             Permit = False
             Message.Add("(   )(   )または(   )²という形になっていません。")
         End If
@@ -64,7 +65,7 @@ Public Class InputControl
 
         Dim Elements() As String = Fm.Split(CType("@", Char))
         For Each Item As String In Elements
-            If Item.Length = 2 Then
+            If Item.Length >= 2 Then
                 Permit = False
                 Message.Add("項の中に変数が２文字含まれています。")
             End If
@@ -79,7 +80,8 @@ Public Class InputControl
                 Permit = False
                 Message.Add("括弧の中の項が３を超えています。")
             End If
-        Else
+        ElseIf IsBracketForm Then
+            ' Only the "(   )(   )" form has two factors to count; other forms were refused above.
             Dim Operation As New List(Of String)
             'まず以下の処理で{単項式}{単項式}の形にする
             Reg = New System.Text.RegularExpressions.Regex("[()]")

@@ -128,7 +128,12 @@ Public Class IsOKAsFormula
 
         End If
 
-        ' An empty formula makes the Substring below throw, so at least one character is required.
+        ' An empty formula has no first or last character to check below, and is refused here.
+        If Fm = "" Then
+            IsCorrect = False
+            ErrorMessage.Add("式がありません。")
+            Exit Sub
+        End If
         Dim Rejection As Regex
 
         ' 式の先頭が「演算記号」「=」「)」

@@ -806,7 +806,7 @@ Public Class PolyMul
         If Tms.Contains("+") Then
             PoM = "２"
         Else
-            PoM = "１"
+            PoM = "３"
         End If
 
         ' Splits after ")²". The squared group goes through Method2_3, and the rest is left

@@ -57,6 +57,11 @@ Public Class PolyMulTests
         Assert.Equal(Poly.ResultRightAnas.Length, Poly.ResultAdv.Length)
         Assert.Equal(HelpTimes, Poly.ResultHelpTimes)
     End Sub
+
+    <Fact>
+    Sub SquareOfThreeTerms_NamesTheFormulaOfItsFirstTwoTerms()
+        Assert.Equal("次に乗法公式３で第１項を展開、第２項を分配法則で括弧をはずします。", New PolyMul("(x-y+3)²").ResultAdv(3))
+    End Sub
 End Class
 
 Public Class InputCheckTests
@@ -74,6 +79,7 @@ Public Class InputCheckTests
     <InlineData("(x+2)3", "「)3」が不適切です。")>
     <InlineData("(x+2)(3)", "「(3)」が不適切です。")>
     <InlineData("(a)²", "「(a)」が不適切です。")>
+    <InlineData("", "式がありません。")>
     Sub IsOKAsFormulaRules(Fm As String, Messages As String)
         Dim OK As New IsOKAsFormula(Fm)
         Assert.Equal(Messages = "", OK.ResultIsCorrect)
@@ -86,6 +92,8 @@ Public Class InputCheckTests
     <InlineData("(x+1)(x+2)(x+3)", "(   )(   )または(   )²という形になっていません。")>
     <InlineData("(x²+1)(x+2)", "項の中に「²」があります。")>
     <InlineData("(xy+1)(x+2)", "項の中に変数が２文字含まれています。")>
+    <InlineData("(xyz+1)(x+2)", "項の中に変数が２文字含まれています。")>
+    <InlineData("(x+1)", "(   )(   )または(   )²という形になっていません。")>
     <InlineData("(x+y+z+1)(x+2)", "括弧の中の項が３を超えています。")>
     <InlineData("(x+y+z+1)²", "括弧の中の項が３を超えています。")>
     <InlineData("(x+0.5)(x+1)", "小数が含まれています。")>

@@ -96,6 +96,19 @@ Public Class Form2Tests
         Assert.Equal("(2x+3)(x+1)" & vbCrLf & vbCrLf & "[0]2x²+2x+3x+3" & vbCrLf & "[1]2x²+5x+3" & vbCrLf & "[2]end" & vbCrLf, F.TxtRightAns.Text)
     End Sub
 
+    <Fact>
+    Sub EnterInTheNumberBox_RefusesANumberOutsideTheRowsAndARowThatCannotBeSolved()
+        Dim Count = File.ReadAllLines(Path.Combine(Application.StartupPath, "多項式の乗法指南一括検証.csv")).Length - 1
+        Dim Enter = Sub() Run(F, "TxtFmN_PreviewKeyDown", F.TxtFmN, New PreviewKeyDownEventArgs(Keys.Enter))
+        For Each No In {"", (Count + 1).ToString}
+            F.TxtFmN.Text = No
+            Assert.Equal("式番号には1から" & Count & "までの数を入れてください。", Message(CloseDialog(Enter)))
+        Next
+        F.TxtFmN.Text = (Count - 1).ToString
+        Assert.Equal("(x+2)(x+　は計算できません。", Message(CloseDialog(Enter)))
+        Assert.Equal("", F.TxtAdv.Text)
+    End Sub
+
     Sub Dispose() Implements IDisposable.Dispose
         F.Close()
     End Sub

@@ -66,7 +66,7 @@ Public Class Form2
 
                         newRow(3) = "○"
 
-                        Dim PolyResult As String() = PolyMulResult.ResultRightAnas()
+                        Dim PolyResult As String() = PolyMulResult.ResultRightAns()
                         ' Only the second-to-last result entry is shown and compared. Fewer than
                         ' two entries throw here, and the Catch marks the row failed.
                         Dim PolyResultRightAns As String = PolyResult(PolyResult.Length - 2)
@@ -171,11 +171,11 @@ Public Class Form2
         ' No syntax or input-rule check runs here before PolyMul, so a formula it cannot take is
         ' caught as in Button1_Click.
         Dim Adv As String()
-        Dim RightAnas As String()
+        Dim RightAns As String()
         Try
             Dim PolyMulResult As New PolyMul(Fm)
             Adv = PolyMulResult.ResultAdv()
-            RightAnas = PolyMulResult.ResultRightAnas()
+            RightAns = PolyMulResult.ResultRightAns()
         Catch ex As Exception
             MessageBox.Show(Me, Fm & "　は計算できません。", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
@@ -194,7 +194,7 @@ Public Class Form2
         TxtRightAns.SelectedText = Fm & vbNewLine & vbNewLine
 
         i = 0
-        For Each Tx As String In RightAnas
+        For Each Tx As String In RightAns
             TxtRightAns.SelectedText = "[" & i.ToString & "]"
             TxtRightAns.SelectedText = Tx & vbNewLine
             i += 1

@@ -70,15 +70,13 @@ Public Class FormMain
     Private KotaeLineYL As Single
 
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        'sizeY
-        Dim EdgeY As Integer = 12
-        Dim TAHY As Integer = 230
-        Dim TASY As Integer = 27 'txtsizeY
-        'sizeX
-        Dim TAWX As Integer = 340
-        Dim PWX As Integer = 300 ' PicProcessHeight
-        Dim PAWX As Integer = 330 ' PicAdviceWidth
-        Dim PAHY As Integer = 150 ' PicAdviceHeight
+        Dim Spacing As Integer = 12
+        Dim TxtWidth As Integer = 230
+        Dim TxtHeight As Integer = 27
+        Dim PicProcessWidth As Integer = 340
+        Dim PicProcessHeight As Integer = 300
+        Dim PicAdviceWidth As Integer = 330
+        Dim PicAdviceHeight As Integer = 150
         Dim BtnWidth As Integer = 80
         Dim BtnHeight As Integer = 30
 
@@ -88,22 +86,22 @@ Public Class FormMain
         Dim MyFont As New Drawing.Font(pfc.Families(0), 12.5F)
 
         With LblPolyMul
-            .Location = New Point(EdgeY, MenuStrip1.Location.Y + MenuStrip1.Height + EdgeY)
+            .Location = New Point(Spacing, MenuStrip1.Location.Y + MenuStrip1.Height + Spacing)
         End With
 
         With TxtEq
             .Location = New Point(LblPolyMul.Location.X, LblPolyMul.Location.Y + LblPolyMul.Height)
-            .Size = New Drawing.Size(TAHY, TASY)
+            .Size = New Drawing.Size(TxtWidth, TxtHeight)
             .Font = MyFont
         End With
 
         With LblProcess
-            .Location = New Point(TxtEq.Location.X, TxtEq.Location.Y + TxtEq.Height + EdgeY)
+            .Location = New Point(TxtEq.Location.X, TxtEq.Location.Y + TxtEq.Height + Spacing)
         End With
 
         With PicProcess
             .Location = New Point(LblProcess.Location.X, LblProcess.Location.Y + LblProcess.Height)
-            .Size = New Drawing.Size(TAWX, PWX)
+            .Size = New Drawing.Size(PicProcessWidth, PicProcessHeight)
             .BorderStyle = BorderStyle.FixedSingle
         End With
 
@@ -114,12 +112,12 @@ Public Class FormMain
         End With
 
         With LblAdvice
-            .Location = New Point(PicProcess.Location.X + PicProcess.Width + EdgeY, LblProcess.Location.Y)
+            .Location = New Point(PicProcess.Location.X + PicProcess.Width + Spacing, LblProcess.Location.Y)
         End With
 
         With PicAdvice
             .Location = New Point(LblAdvice.Location.X, PicProcess.Location.Y)
-            .Size = New Drawing.Size(PAWX, PAHY)
+            .Size = New Drawing.Size(PicAdviceWidth, PicAdviceHeight)
             .BorderStyle = BorderStyle.FixedSingle
         End With
 
@@ -131,21 +129,21 @@ Public Class FormMain
         End With
 
         With BtnStart
-            .Location = New Point(PicAdvice.Location.X, PicAdvice.Location.Y + PicAdvice.Height + EdgeY)
+            .Location = New Point(PicAdvice.Location.X, PicAdvice.Location.Y + PicAdvice.Height + Spacing)
             .Size = New Drawing.Size(BtnWidth, BtnHeight)
         End With
         With LblDmy
-            .Location = New Point(BtnStart.Location.X + BtnStart.Width + EdgeY)
+            .Location = New Point(BtnStart.Location.X + BtnStart.Width + Spacing)
             .Visible = False
         End With
 
         With BtnNext
-            .Location = New Point(BtnStart.Location.X, BtnStart.Location.Y + BtnStart.Height + EdgeY)
+            .Location = New Point(BtnStart.Location.X, BtnStart.Location.Y + BtnStart.Height + Spacing)
             .Size = New Drawing.Size(BtnWidth, BtnHeight)
         End With
 
         With LblAns
-            .Location = New Point(BtnNext.Location.X, BtnNext.Location.Y + BtnNext.Height + EdgeY)
+            .Location = New Point(BtnNext.Location.X, BtnNext.Location.Y + BtnNext.Height + Spacing)
         End With
 
         With LblRemain
@@ -154,17 +152,17 @@ Public Class FormMain
 
         With TxtMyAns
             .Location = New Point(LblAns.Location.X, LblAns.Location.Y + LblAns.Height)
-            .Size = New Drawing.Size(TAHY, TASY)
+            .Size = New Drawing.Size(TxtWidth, TxtHeight)
             .Font = MyFont
         End With
 
         With BtnJudge
-            .Location = New Point(TxtMyAns.Location.X, TxtMyAns.Location.Y + TxtMyAns.Height + EdgeY)
+            .Location = New Point(TxtMyAns.Location.X, TxtMyAns.Location.Y + TxtMyAns.Height + Spacing)
             .Size = New Drawing.Size(BtnWidth, BtnHeight)
         End With
 
         With BtnThrough
-            .Location = New Point(BtnJudge.Location.X + BtnJudge.Width + EdgeY, BtnJudge.Location.Y)
+            .Location = New Point(BtnJudge.Location.X + BtnJudge.Width + Spacing, BtnJudge.Location.Y)
             .Size = New Drawing.Size(BtnWidth, BtnHeight)
         End With
 
@@ -178,7 +176,7 @@ Public Class FormMain
         Me.Top = My.Settings.Top
 
         'formSize
-        ClientSize = New Drawing.Size(PicAdvice.Location.X + PicAdvice.Width + EdgeY, PicProcess.Location.Y + PicProcess.Height + EdgeY)
+        ClientSize = New Drawing.Size(PicAdvice.Location.X + PicAdvice.Width + Spacing, PicProcess.Location.Y + PicProcess.Height + Spacing)
         'formBorder
         Me.FormBorderStyle = FormBorderStyle.FixedSingle
         Me.MaximizeBox = False
@@ -242,7 +240,7 @@ Public Class FormMain
         SetVSBProcess()
         Process.Add(Space(2) + OrgEq)
         Adv = Poly.ResultAdv
-        RightAns = Poly.ResultRightAnas
+        RightAns = Poly.ResultRightAns
         HelpTimes = Poly.ResultHelpTimes
         BtnThrough.Text = "スルー(" & HelpTimes & ")"
         ' Step and skip counters restart for each new problem.
@@ -558,13 +556,13 @@ L0:
     ''' longer ones become "□…N文字". For example, 14 characters give "□…14文字".
     ''' </summary>
     Private Function Asterisk(ByVal Ltrs As String) As String
-        Dim WellLtrs As Integer = Ltrs.Length
+        Dim LtrsLength As Integer = Ltrs.Length
 
         Asterisk = ""
-        If WellLtrs > 10 Then
-            Asterisk = "□…" + CStr(WellLtrs) + "文字"
+        If LtrsLength > 10 Then
+            Asterisk = "□…" + CStr(LtrsLength) + "文字"
         Else
-            For n = 1 To WellLtrs Step 1
+            For n = 1 To LtrsLength Step 1
                 Asterisk = Asterisk & "□"
             Next n
         End If
@@ -576,9 +574,9 @@ L0:
     ''' </summary>
     Private Function UnderLine(ByVal Ltrs As String) As String
         LblDmy.Text = Ltrs
-        Dim wWE As Integer = LblDmy.Width
+        Dim LtrsWidth As Integer = LblDmy.Width
         UnderLine = ""
-        Do Until LblDmy.Width > wWE
+        Do Until LblDmy.Width > LtrsWidth
             UnderLine = UnderLine + "‾"
             LblDmy.Text = UnderLine
         Loop
@@ -694,7 +692,7 @@ L0:
 
     ''' <summary>
     ''' The answer line is built once unindented to measure its rightmost x and lowest y. It is then
-    ''' replaced by a five-space indented copy. hMax holds x and wMax holds y.
+    ''' replaced by a five-space indented copy.
     ''' </summary>
     Private Sub FinalAnswer(ByVal MyAns As String)
         Dim AnsLine As String = "答　" & MyAns
@@ -705,23 +703,23 @@ L0:
         ProcessData = Data.Result
         Dim PA() As String = ProcessData.Last.Split("#"c)
 
-        Dim hMax As Single = 0
-        Dim wMax As Single = 0
+        Dim MaxX As Single = 0
+        Dim MaxY As Single = 0
         For Each mw As String In PA
             Dim mm() As String = mw.Split("@"c)
             Dim X As Single = CSng(mm(3))
-            If X > hMax Then
-                hMax = X
+            If X > MaxX Then
+                MaxX = X
             End If
             Dim Y As Single = CSng(mm(4))
-            If Y > wMax Then
-                wMax = Y
+            If Y > MaxY Then
+                MaxY = Y
             End If
         Next
         ' For example, a rightmost x of 100 gives a line length of 114.3, and a lowest y of 60
         ' gives an underline y of 82.
-        KotaeLineMeasure = hMax + 14.3F
-        KotaeLineYL = wMax + LFU
+        KotaeLineMeasure = MaxX + 14.3F
+        KotaeLineYL = MaxY + LFU
 
         Process.Remove(Process.Last)
         Process.Add(Space(5) + AnsLine)
@@ -903,8 +901,8 @@ L0:
         Dim bpY As Integer = Me.Top + Me.Height
         ' Passes the form's bottom-left corner as "x,y". For example, Left 100, Top 50 and Height
         ' 450 give "100,500".
-        Dim bigPoint As String = CStr(bpX) & "," & CStr(bpY)
-        Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\SKPoMu.exe", bigPoint)
+        Dim BottomLeft As String = CStr(bpX) & "," & CStr(bpY)
+        Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\SKPoMu.exe", BottomLeft)
     End Sub
 
     Private Sub ToolTip1_Draw(sender As Object, e As DrawToolTipEventArgs) Handles ToolTip1.Draw
@@ -956,7 +954,7 @@ L0:
         End With
     End Sub
 
-    Private Sub ツールTToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ツールTToolStripMenuItem.Click
+    Private Sub ツールTToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ツールTToolStripMenuItem.Click
 
     End Sub
 End Class

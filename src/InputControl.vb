@@ -93,12 +93,12 @@ Public Class InputControl
             Fm = Fm.Replace("@@", "@")
             '@記号で２分割
             Elements = Fm.Split(CType("@", Char))
-            Dim From1 As String = Elements(0)
-            Dim From2 As String = Elements(1)
+            Dim Factor1 As String = Elements(0)
+            Dim Factor2 As String = Elements(1)
             '２つの単項式をそれぞれ項に分解する
-            Dim From1Count As Integer = GetTermCount(From1)
-            Dim From2Count As Integer = GetTermCount(From2)
-            If From1Count > 3 OrElse From2Count > 3 Then
+            Dim Factor1Count As Integer = GetTermCount(Factor1)
+            Dim Factor2Count As Integer = GetTermCount(Factor2)
+            If Factor1Count > 3 OrElse Factor2Count > 3 Then
                 Permit = False
                 Message.Add("括弧の中の項が３を超えています。")
             End If

@@ -32,7 +32,7 @@ Public Class PolyMul
         Return Adv
     End Function
 
-    Function ResultRightAnas() As String() '戻り値として答えの文字列で入った配列を返す。
+    Function ResultRightAns() As String() '戻り値として答えの文字列で入った配列を返す。
         Return RightAns
     End Function
 
@@ -756,9 +756,9 @@ Public Class PolyMul
         Dim Tms = Fm.Substring(1, Fm.Length - 3)
         Restore(Tms)
         TakeApart(Tms)
-        Dim Ator = Element
-        Tms = Make(Ator(0) + Ator(1))
-        Dim PSign = Ator(2)
+        Dim Ele = Element
+        Tms = Make(Ele(0) + Ele(1))
+        Dim PSign = Ele(2)
         Dim Ce1 = LargeVar(Tms)
         Adv(Nm) = Ce1 + "=" + Tms + "と置いて式を作ります。 "
 
@@ -1422,19 +1422,19 @@ Public Class PolyMul
         If Ptn2.Length = 2 Then '括弧のなかに項がたがいに符号が異なりながら互いに共通な項同士がふたつある場合
             Restore(Fm1)
             TakeApart(Fm1)
-            Dim Die1 = Element
-            If Die1(0).Contains(Ptn2(0)) Then '1番目がPtn2(0)と共通なら
-                Kb1 = Make(Die1(0) + Die1(1))
+            Dim Ele1 = Element
+            If Ele1(0).Contains(Ptn2(0)) Then '1番目がPtn2(0)と共通なら
+                Kb1 = Make(Ele1(0) + Ele1(1))
             Else
-                Kb1 = Make(Die1(1) + Die1(0))
+                Kb1 = Make(Ele1(1) + Ele1(0))
             End If
             Restore(Fm2)
             TakeApart(Fm2)
-            Dim Die2 = Element
-            If Die2(0).Contains(Ptn2(0)) Then
-                Kb2 = Make(Die2(0) + Die2(1))
+            Dim Ele2 = Element
+            If Ele2(0).Contains(Ptn2(0)) Then
+                Kb2 = Make(Ele2(0) + Ele2(1))
             Else
-                Kb2 = Make(Die2(1) + Die2(0))
+                Kb2 = Make(Ele2(1) + Ele2(0))
             End If
 
             Dim Vflg1 = Make(Fm1) <> Make(Kb1)
@@ -1447,19 +1447,19 @@ Public Class PolyMul
                 End If
                 Restore(Fm1)
                 TakeApart(Fm1)
-                Die1 = Element
-                If Die1(0).Contains(Ptn2(0)) Then '1番目がPtn2(0)と共通なら
-                    Fm1 = Make(Die1(0) + Die1(1))
+                Ele1 = Element
+                If Ele1(0).Contains(Ptn2(0)) Then '1番目がPtn2(0)と共通なら
+                    Fm1 = Make(Ele1(0) + Ele1(1))
                 Else
-                    Fm1 = Make(Die1(1) + Die1(0))
+                    Fm1 = Make(Ele1(1) + Ele1(0))
                 End If
                 Restore(Fm2)
                 TakeApart(Fm2)
-                Die2 = Element
-                If Die2(0).Contains(Ptn2(0)) Then
-                    Fm2 = Make(Die2(0) + Die2(1))
+                Ele2 = Element
+                If Ele2(0).Contains(Ptn2(0)) Then
+                    Fm2 = Make(Ele2(0) + Ele2(1))
                 Else
-                    Fm2 = Make(Die2(1) + Die2(0))
+                    Fm2 = Make(Ele2(1) + Ele2(0))
                 End If
                 Fm = "(" + Fm1 + ")(" + Fm2 + ")"
                 If Sign = "-1" Then

@@ -1,7 +1,7 @@
 Public Class PolyMulSheet
     Public Formulas As List(Of String)
 
-    Private Sub EqSheet_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub PolyMulSheet_Load(sender As Object, e As EventArgs) Handles Me.Load
         Me.Left = FormMain.Left + FormMain.Width
         Me.Top = FormMain.Top
         FormBorderStyle = FormBorderStyle.FixedToolWindow
@@ -22,7 +22,7 @@ Public Class PolyMulSheet
         End With
     End Sub
 
-    Private Sub EqSheet_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub PolyMulSheet_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Dim lbls(Formulas.Count - 1) As Label
         For i = 0 To lbls.Length - 1
             lbls(i) = New Label()

@@ -53,8 +53,8 @@ Public Class PolyMulTests
     <InlineData("(a+b)(b+c)", "(b+a)(b+c)|b²+(a+c)b+ac|b²+ab+bc+ac|b²+ab+bc+ca", 2)>
     Sub StepsOfEachMethod(Product As String, Steps As String, HelpTimes As Integer)
         Dim Poly As New PolyMul(Product)
-        Assert.Equal(Steps.Split("|"c).Concat({"end"}), Poly.ResultRightAnas)
-        Assert.Equal(Poly.ResultRightAnas.Length, Poly.ResultAdv.Length)
+        Assert.Equal(Steps.Split("|"c).Concat({"end"}), Poly.ResultRightAns)
+        Assert.Equal(Poly.ResultRightAns.Length, Poly.ResultAdv.Length)
         Assert.Equal(HelpTimes, Poly.ResultHelpTimes)
     End Sub
 

@@ -19,7 +19,7 @@ Public Class BuildPaintData
 
     Private Sub Main(ByVal Lines As List(Of String), ByVal Pic As PictureBox)
         Dim pfc As New Drawing.Text.PrivateFontCollection
-        pfc.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
+        pfc.AddFontFile(Application.StartupPath & "\Parts\" & FormMain.BaseFontName)
         Dim MyFont As New Drawing.Font(pfc.Families(0), 12.5F)
         Dim MeFont As New Drawing.Font("メイリオ", 10)
         Dim Sf As StringFormat = CType(StringFormat.GenericTypographic.Clone, StringFormat)

@@ -71,7 +71,7 @@ Public Class Form2
                         ' two entries throw here, and the Catch marks the row failed.
                         Dim PolyResultRightAns As String = PolyResult(PolyResult.Length - 2)
 
-                        newRow(4) = PolyResultRightAns.ToString
+                        newRow(4) = PolyResultRightAns
                         newRow(5) = CollAns(i)
 
                         ' This is an exact string match, so different spacing, term order or an

@@ -61,7 +61,7 @@ Public Class FormMain
     Private Const LFH = 11
     Private MouseValue As Integer
 
-    Private Const BaseFontName As String = "MathAppli.ttf"
+    Friend Const BaseFontName As String = "MathAppli.ttf"
 
     ''' <summary>
     ''' Set by FinalAnswer and read when PicProcess draws the underline under the answer line.
@@ -80,7 +80,7 @@ Public Class FormMain
         Dim BtnWidth As Integer = 80
         Dim BtnHeight As Integer = 30
 
-        pfc.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
+        pfc.AddFontFile(Application.StartupPath & "\Parts\" & BaseFontName)
         ' This local font, not the MyFont field, goes to the two text boxes. The field is rebuilt
         ' on every paint.
         Dim MyFont As New Drawing.Font(pfc.Families(0), 12.5F)
@@ -195,10 +195,8 @@ Public Class FormMain
 
         If (OK.ResultIsCorrect = False) Then
             BtnNext.Enabled = False
-            Dim Message As New List(Of String)
             Dim Msg As String = ""
-            Message = OK.ResultErrorMessage
-            For Each n As String In Message
+            For Each n As String In OK.ResultErrorMessage
                 Msg = Msg + n + vbCrLf
             Next
             Msg += "もう一度式を入れ直してください。"
@@ -213,10 +211,8 @@ Public Class FormMain
         Dim InCtrl As New InputControl(OrgEq)
 
         If (InCtrl.ResultPermit = False) Then
-            Dim Message As New List(Of String)
             Dim Msg As String = ""
-            Message = InCtrl.ResultMessage
-            For Each n As String In Message
+            For Each n As String In InCtrl.ResultMessage
                 Msg = Msg + n + vbCrLf
             Next
             Msg += "もう一度式を入れ直してください。"
@@ -320,7 +316,7 @@ L0:
             Dim cs As Single = wh / 10
 
             Dim pfc As New Drawing.Text.PrivateFontCollection
-            pfc.AddFontFile(Application.StartupPath & "\Parts\MathAppli.ttf")
+            pfc.AddFontFile(Application.StartupPath & "\Parts\" & BaseFontName)
             MyFont = New Drawing.Font(pfc.Families(0), 12.5F)
             Dim MeFont As New Drawing.Font("メイリオ", wh)
 
@@ -397,7 +393,7 @@ L0:
             Dim wh As Single = 10 '.Height
             Dim cs As Single = wh / 10
             Dim pfc As New Drawing.Text.PrivateFontCollection
-            pfc.AddFontFile(Application.StartupPath + "\Parts\MathAppli.ttf")
+            pfc.AddFontFile(Application.StartupPath + "\Parts\" + BaseFontName)
             MyFont = New Drawing.Font(pfc.Families(0), 12.5F)
             Dim MeFont As New Drawing.Font("メイリオ", wh)
 
@@ -444,7 +440,7 @@ L0:
     End Sub
 
     ''' <summary>
-    ''' Height of the drawn content is the y of the last segment of the last line plus 11 plus two
+    ''' Height of the drawn content is the y of the last segment of the last line plus LFH plus two
     ''' line feeds. For example, y 200 gives 200+11+44 = 255. Enumerable.Last throws on an empty
     ''' list, so this is only called after a build.
     ''' </summary>
@@ -452,7 +448,7 @@ L0:
         Dim worldHeight As Single
         Dim Last() As String = Data.Last.Split("#"c)
         Dim lm() As String = Last.Last.Split("@"c)
-        worldHeight = CSng(lm(4)) + 11 + LFU + LFU
+        worldHeight = CSng(lm(4)) + LFH + LFU + LFU
         Return worldHeight
     End Function
 
@@ -597,9 +593,9 @@ L0:
         ElseIf (e.KeyChar >= "0"c AndAlso e.KeyChar <= "9"c) OrElse (e.KeyChar >= "a"c AndAlso e.KeyChar <= "z"c) OrElse e.KeyChar = "A"c OrElse e.KeyChar = "X"c OrElse e.KeyChar = "+"c OrElse e.KeyChar = "-"c OrElse e.KeyChar = ")"c OrElse e.KeyChar = "}"c OrElse e.KeyChar = "²"c OrElse e.KeyChar = ControlChars.Back Then
             e.KeyChar = e.KeyChar
         ElseIf e.KeyChar = "("c OrElse e.KeyChar = "{"c Then
-            If CStr(e.KeyChar) = "(" Then
+            If e.KeyChar = "("c Then
                 TxtMyAns.SelectedText = ")"
-            ElseIf CStr(e.KeyChar) = "{" Then
+            ElseIf e.KeyChar = "{"c Then
                 TxtMyAns.SelectedText = "}"
             End If
             With TxtMyAns
@@ -637,8 +633,7 @@ L0:
     End Sub
 
     Private Sub 操作説明MToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 操作説明MToolStripMenuItem.Click
-        Dim p As System.Diagnostics.Process
-        p = System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\多項式の乗法指南操作説明書.pdf")
+        System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\多項式の乗法指南操作説明書.pdf")
     End Sub
 
     Private Sub バージョン情報AToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles バージョン情報AToolStripMenuItem.Click
@@ -902,7 +897,7 @@ L0:
         ' Passes the form's bottom-left corner as "x,y". For example, Left 100, Top 50 and Height
         ' 450 give "100,500".
         Dim BottomLeft As String = CStr(bpX) & "," & CStr(bpY)
-        Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\SKPoMu.exe", BottomLeft)
+        System.Diagnostics.Process.Start(Application.StartupPath + "\Parts\SKPoMu.exe", BottomLeft)
     End Sub
 
     Private Sub ToolTip1_Draw(sender As Object, e As DrawToolTipEventArgs) Handles ToolTip1.Draw

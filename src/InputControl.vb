@@ -63,7 +63,7 @@ Public Class InputControl
         If Fm.StartsWith("@") Then Fm = Fm.Substring(1)
         If Fm.EndsWith("@") Then Fm = Fm.Substring(0, Fm.Length - 1)
 
-        Dim Elements() As String = Fm.Split(CType("@", Char))
+        Dim Elements() As String = Fm.Split("@"c)
         For Each Item As String In Elements
             If Item.Length >= 2 Then
                 Permit = False
@@ -92,7 +92,7 @@ Public Class InputControl
             ' "@".
             Fm = Fm.Replace("@@", "@")
             '@記号で２分割
-            Elements = Fm.Split(CType("@", Char))
+            Elements = Fm.Split("@"c)
             Dim Factor1 As String = Elements(0)
             Dim Factor2 As String = Elements(1)
             '２つの単項式をそれぞれ項に分解する
@@ -123,7 +123,7 @@ Public Class InputControl
         Fm = Symbol.Replace(Fm, "@")
         ' A leading sign is not a separator, so "-x+1" counts as 2 terms, not 3.
         If Fm.StartsWith("@") Then Fm = Fm.Substring(1)
-        Dim Elements() As String = Fm.Split(CType("@", Char))
+        Dim Elements() As String = Fm.Split("@"c)
         Return Elements.Length
     End Function
 End Class

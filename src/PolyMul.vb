@@ -47,7 +47,7 @@ Public Class PolyMul
         ' Method6, 9, 10, 11, 12 and 14 clear this flag, so the formula methods they call
         ' compute without recording their own expansion steps. Only this line sets it back.
         NeedAdvice = True '基本アドバイスはある
-        Nm = CInt(0)
+        Nm = 0
         ' TakeOutMinus and Method13 set this to "-1". From then on every recorded answer
         ' passes through FmAddMinus, while Fm itself is kept without the minus.
         Sign = ""
@@ -1579,8 +1579,7 @@ Public Class PolyMul
         Fm = Fm.Replace("+", "," + "+")
         Fm = Fm.Replace("(", "," + "(")
         Fm = Fm.Replace(")", "," + ")")
-        Dim List As New List(Of String)
-        List = Fm.Split(","c).ToList
+        Dim List As List(Of String) = Fm.Split(","c).ToList
         List.RemoveAt(0)
         Element = List.ToArray
         '配列Elementの1つの要素は1つの項になっている．
